@@ -462,36 +462,39 @@ Public Class Form1
         writeFile(442) = "echo ""</html>\n"";"
 
 
-        sshServer.RunCommand("rm /var/www/updatefile1.txt")
-        sshServer.RunCommand("rm /var/www/updatefile2.txt")
+        Try
+            sshServer.RunCommand("rm /var/www/updatefile1.txt")
+            sshServer.RunCommand("rm /var/www/updatefile2.txt")
 
-        For count = 1 To 442
-            Try
-                sshServer.RunCommand("echo '" & writeFile(count) & "' >> /var/www/updatefile1.txt")
-            Catch
-                MsgBox("データ転送エラーが発生しました。　再度アップデートボタンをクリックしてください。")
-                TextBox1.Text = ""
-                Label2.Text = ""
-                Exit Sub
-            End Try
-            Label2.Text = count & "/442行目書き込み中"
+            For count = 1 To 442
+                Try
+                    sshServer.RunCommand("echo '" & writeFile(count) & "' >> /var/www/updatefile1.txt")
+                Catch
+                    MsgBox("データ転送エラーが発生しました。　再度アップデートボタンをクリックしてください。")
+                    TextBox1.Text = ""
+                    Label2.Text = ""
+                    Exit Sub
+                End Try
+                Label2.Text = count & "/442行目書き込み中"
+                Label2.Refresh()
+            Next
+
+            Label2.Text = "設定ファイル作成中"
             Label2.Refresh()
-        Next
+            sshServer.RunCommand("iconv -f UTF8 -t SHIFT-JIS /var/www/updatefile1.txt -o /var/www/updatefile2.txt")
+            sshServer.RunCommand("cp -f /var/www/updatefile2.txt /var/www/index.php")
+            sshServer.RunCommand("rm /var/www/updatefile1.txt")
+            sshServer.RunCommand("rm /var/www/updatefile2.txt")
 
-        Label2.Text = "設定ファイル作成中"
-        Label2.Refresh()
-        sshServer.RunCommand("iconv -f UTF8 -t SHIFT-JIS /var/www/updatefile1.txt -o /var/www/updatefile2.txt")
-        sshServer.RunCommand("cp -f /var/www/updatefile2.txt /var/www/index.php")
-        sshServer.RunCommand("rm /var/www/updatefile1.txt")
-        sshServer.RunCommand("rm /var/www/updatefile2.txt")
+            sshServer.RunCommand("test -e /etc/ServerPassword || echo -n admin > /etc/ServerPassword")
+            sshServer.RunCommand("echo ServerPasswordSet > /etc/ServerPasswordSet")
 
-        sshServer.RunCommand("echo -n admin > /etc/ServerPassword")
-        sshServer.RunCommand("echo ServerPasswordSet > /etc/ServerPasswordSet")
-
-        sshServer.RunCommand("chmod 666 /etc/ServerPassword")
-        sshServer.RunCommand("chmod 666 /etc/ServerPasswordSet")
-        Label2.Text = "完了しました"
-        sshServer.Close()
+            sshServer.RunCommand("chmod 666 /etc/ServerPassword")
+            sshServer.RunCommand("chmod 666 /etc/ServerPasswordSet")
+            Label2.Text = "完了しました"
+        Finally
+            sshServer.Close()
+        End Try
 
     End Sub
 End Class
